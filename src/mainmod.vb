@@ -133,12 +133,11 @@ Module mainmod
     Public Function TechnicienFISI(ByRef c As TextBox, ByRef d As Date, ByRef t As Date) As Boolean
         Dim s As String
 
-        ' The length check trims but the comparison does not, so the box must hold exactly four
-        ' digits: the month of d followed by the minutes of t. For 14/03 and 10:07 the code is
-        ' "0307".
+        ' The box, trimmed, must hold four digits: the month of d followed by the minutes of t.
+        ' For 14/03 and 10:07 the code is "0307".
         If Len(Trim(c.Text)) = 4 Then
             s = VB6.Format(d, "mm") & VB6.Format(t, "nn")
-            If s = c.Text Then
+            If s = Trim(c.Text) Then
                 TechnicienFISI = True
             End If
         End If
@@ -150,7 +149,7 @@ Module mainmod
     ''' nothing selected gives "".
     ''' </summary>
     Public Function CalculCodeTechnicien(ByRef c As ComboBox, ByRef d As Date, ByRef t As Date) As String
-        Dim dat(6) As Integer, i As Short, ent As Integer
+        Dim dat(6) As Integer, i As Short, ent As Long
 
         d = Trim(d)
         t = Trim(t)
@@ -171,8 +170,7 @@ Module mainmod
             ent = dat(1) * (c.SelectedIndex + 1)
             For i = 2 To 6
                 If dat(i) <> 0 Then
-                    ' Integer arithmetic: a large product raises an overflow exception, and
-                    ' nothing here catches it.
+                    ' Long arithmetic: the largest product of the parts fits.
                     ent = ent * dat(i)
                 Else
                     ent = ent * 7
@@ -228,14 +226,21 @@ GestionErreur:
 
     End Sub
 
-    Public Sub OuvrirBases()
+    ''' <summary>
+    ''' The teletransmission base that [general] baseenvoi of tcini names.
+    ''' </summary>
+    Public Function CheminBaseEnvoi() As String
         Dim ind As Integer
         Dim ret As String = Space(255)
 
         ' The return value is the number of characters copied, so Left trims the space padding. A
         ' missing key gives an empty path.
         ind = GetPrivateProfileString("general", "baseenvoi", "", ret, 255, tcini)
-        db_envoi = UpgradeSupport.DAODBEngine_definst.OpenDatabase(Left(ret, ind))
+        CheminBaseEnvoi = Left(ret, ind)
+    End Function
+
+    Public Sub OuvrirBases()
+        db_envoi = UpgradeSupport.DAODBEngine_definst.OpenDatabase(CheminBaseEnvoi())
     End Sub
 
     Public Sub FermerBases()
@@ -246,14 +251,28 @@ GestionErreur:
 
     Public Sub NettoyerBAL()
         Dim n As Integer
-        Dim BAL As String
-        Dim ssdir, f As String, dossiers() As String
-        Dim nbdir As Short
-        Dim BALIn As String
         Dim fichiers() As String, nbf As Short
-        Dim s As VB6.FixedLengthString
 
         On Error Resume Next
+
+        nbf = ListerFichiersBAL(fichiers)
+
+        ' Deletion waits until every listing is finished. A file that cannot be deleted is skipped
+        ' under On Error Resume Next.
+        For n = 1 To nbf
+            Kill(fichiers(n))
+        Next
+
+        Cursor.Current = Cursors.Default
+    End Sub
+
+    ''' <summary>
+    ''' Reads from tcini the mailbox folder and the reception folder inside each of its folders,
+    ''' each ending in "\".
+    ''' </summary>
+    Public Sub LireCheminsBAL(ByRef BAL As String, ByRef BALIn As String)
+        Dim n As Integer
+        Dim s As VB6.FixedLengthString
 
         s = New VB6.FixedLengthString(255)
 
@@ -270,6 +289,23 @@ GestionErreur:
         If Right(BALIn, 1) <> "\" Then
             BALIn = BALIn & "\"
         End If
+    End Sub
+
+    ''' <summary>
+    ''' Lists into fichiers, 1-based, the files directly in the reception folder of each folder of
+    ''' the mailbox, and returns their count.
+    ''' </summary>
+    Public Function ListerFichiersBAL(ByRef fichiers() As String) As Short
+        Dim n As Integer
+        Dim BAL As String
+        Dim ssdir, f As String, dossiers() As String
+        Dim nbdir As Short
+        Dim BALIn As String
+        Dim nbf As Short
+
+        On Error Resume Next
+
+        LireCheminsBAL(BAL, BALIn)
 
         nbdir = 0
         nbf = 0
@@ -309,14 +345,8 @@ GestionErreur:
             End If
         Next n
 
-        ' Deletion waits until every listing is finished. A file that cannot be deleted is skipped
-        ' under On Error Resume Next.
-        For n = 1 To nbf
-            Kill(fichiers(n))
-        Next
-
-        Cursor.Current = Cursors.Default
-    End Sub
+        ListerFichiersBAL = nbf
+    End Function
 
     ''' <summary>
     ''' Returns the CONTENT-DESCRIPTION value up to the first line break and counts it in

@@ -1,0 +1,3 @@
+Module UpgradeSupport
+    Friend DAODBEngine_definst As New DAO.DBEngine
+End Module
