@@ -9,7 +9,7 @@ Friend Class frmMain
     Friend cboEtat As New ComboBox
     Friend cboCD As New ComboBox
     Friend lstResultat As New ListBox
-    ' La date et l'heure d'ouverture, gardées pour la session.
+    ' The date and the time of day at which the window opened, kept for the session.
     Friend d As Date
     Friend t As Date
 
@@ -91,6 +91,7 @@ Friend Class frmMain
                     Exit Sub
                 End If
                 chaine = txtLots.Text
+                ' Each item of the list is a lot or a range of at most 100 lots.
                 ReDim lots(100 * (UBound(Split(chaine, ";")) + 1) + 1)
                 outils.DecomposerChaine(chaine, ";", lots, True)
                 qd = db_envoi.CreateQueryDef("", "update lot set etat = [nouveletat] where idps = [lotidps] and nolot = [lotnolot]")

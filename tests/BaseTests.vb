@@ -15,16 +15,19 @@ Public Class BaseTests
         Dim b As String = NouvelleBase(Praticiens & "insert into lot values (10, 1, 0), (11, 1, 0), (12, 1, 0), (13, 1, 0), (14, 1, 0), (12, 2, 0);")
         Dim frm As frmMain = OuvrirBase(b)
         frm.cboPraticien.SelectedIndex = 0
-        frm.cboEtat.SelectedIndex = ETATLOT.ENVOYE_3
         frm.txtLots.Text = "10;12-13"
+        frm.ExecuterOperation(0)
+        Assert.Equal("1-10:0 1-11:0 1-12:0 1-13:0 1-14:0 2-12:0", Etats(b))
+        frm.cboEtat.SelectedIndex = ETATLOT.ENVOYE_3
         frm.ExecuterOperation(0)
         Assert.Equal("1-10:3 1-11:0 1-12:3 1-13:3 1-14:0 2-12:0", Etats(b))
         frm.cboEtat.SelectedIndex = ETATLOT.ARLRECU_4
         frm.txtLots.Text = ""
         frm.ExecuterOperation(0)
         Assert.Equal("1-10:3 1-11:0 1-12:3 1-13:3 1-14:0 2-12:0", Etats(b))
-        Assert.StartsWith("3 lot(s)", frm.lstResultat.Items(0))
-        Assert.StartsWith("0 lot(s)", frm.lstResultat.Items(1))
+        Assert.Equal("Aucun état choisi", frm.lstResultat.Items(0))
+        Assert.StartsWith("3 lot(s)", frm.lstResultat.Items(1))
+        Assert.StartsWith("0 lot(s)", frm.lstResultat.Items(2))
         frm.Close()
     End Sub
 

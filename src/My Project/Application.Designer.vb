@@ -2,12 +2,7 @@ Namespace My
 
     Partial Friend Class MyApplication
 
-        Public Sub New()
-            MyBase.New(Global.Microsoft.VisualBasic.ApplicationServices.AuthenticationMode.Windows)
-            Me.ShutdownStyle = Global.Microsoft.VisualBasic.ApplicationServices.ShutdownMode.AfterMainFormCloses
-        End Sub
-
-        ' tcini : le premier argument de la ligne de commande, sinon TCmaint.ini à côté du programme.
+        ' tcini is the first command-line argument, else TCmaint.ini beside the program.
         Protected Overrides Sub OnCreateMainForm()
             If CommandLineArgs.Count > 0 Then
                 tcini = CommandLineArgs(0)

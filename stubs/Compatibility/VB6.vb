@@ -6,7 +6,7 @@ Namespace Microsoft.VisualBasic.Compatibility.VB6
 
         ' On a date, "mm" is the month and "nn" the minutes; a number or a numeric string is
         ' formatted as a number.
-        Public Function Format(ByVal Expression As Object, Optional ByVal Style As String = "") As String
+        Public Function Format(ByVal Expression As Object, ByVal Style As String) As String
             If TypeOf Expression Is Date Then
                 Style = Style.Replace("mm", "MM").Replace("nn", "mm")
             ElseIf TypeOf Expression Is String AndAlso IsNumeric(Expression) Then

@@ -127,9 +127,6 @@ Namespace DAO
             End Get
         End Property
 
-        Public Sub Close()
-        End Sub
-
     End Class
 
     ' A field of a Recordset row, or a parameter of a QueryDef.
