@@ -1,5 +1,3 @@
-Imports Mono.Data.Sqlite
-
 ' The tests share tcini, db_envoi and the forms: one at a time.
 <Assembly: CollectionBehavior(DisableTestParallelization:=True)>
 

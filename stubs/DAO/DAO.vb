@@ -1,6 +1,5 @@
 ' Stand-in for the DAO library: the members that TCmaint calls, handing on to an SQLite file
 ' through Mono.Data.Sqlite.
-Imports Mono.Data.Sqlite
 
 Namespace DAO
 
