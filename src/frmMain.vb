@@ -116,22 +116,21 @@ Friend Class frmMain
                 NettoyerBAL()
                 Ecrire("Dossier BAL nettoyé")
             Case 5
+                ' Each message is counted under its label; with a category chosen, those of that
+                ' category are deleted.
                 nbf = ListerFichiersBAL(fichiers)
+                nbtabmsg = 0
+                For i = 1 To nbf
+                    If AnalyserMessage(outils.LireFichierBinaire(fichiers(i), FreeFile())) = cboCD.Text And cboCD.SelectedIndex > 0 Then
+                        Kill(fichiers(i))
+                        n = n + 1
+                    End If
+                Next i
                 If cboCD.SelectedIndex = 0 Then
-                    nbtabmsg = 0
-                    For i = 1 To nbf
-                        AnalyserMessage(outils.LireFichierBinaire(fichiers(i), FreeFile()))
-                    Next i
                     For i = 1 To nbtabmsg
                         Ecrire(tabmsg(i) & " : " & nbmsg(i))
                     Next i
                 Else
-                    For i = 1 To nbf
-                        If AnalyserMessage(outils.LireFichierBinaire(fichiers(i), FreeFile())) = cboCD.Text Then
-                            Kill(fichiers(i))
-                            n = n + 1
-                        End If
-                    Next i
                     Ecrire(n & " message(s) " & cboCD.Text & " supprimé(s)")
                 End If
             Case 6

@@ -19,7 +19,7 @@ Namespace DAO
 
         ' Writes a compacted copy of SrcName into DstName.
         Public Sub CompactDatabase(ByVal SrcName As String, ByVal DstName As String)
-            Dim db As New Database(Connecter(SrcName))
+            Dim db As Database = OpenDatabase(SrcName)
             Try
                 Dim qd As QueryDef = db.CreateQueryDef("", "vacuum into [dst]")
                 qd.Parameters("dst").Value = DstName
@@ -31,7 +31,7 @@ Namespace DAO
 
         ' Checks the file and rebuilds its indexes; an error on a file that is not a base.
         Public Sub RepairDatabase(ByVal Name As String)
-            Dim db As New Database(Connecter(Name))
+            Dim db As Database = OpenDatabase(Name)
             Try
                 Dim rs As Recordset = db.OpenRecordset("pragma integrity_check")
                 If rs.Fields(0).Value <> "ok" Then
