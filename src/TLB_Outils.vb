@@ -14,7 +14,7 @@ Friend Class TLB_Outils
         Dim wSecond As Short
         Dim wMilliseconds As Short
     End Structure
-    Private Declare Sub GetSystemTime Lib "kernel32" (ByRef lpSystemTime As SYSTEMTIME)
+    Private Declare Sub GetLocalTime Lib "kernel32" (ByRef lpSystemTime As SYSTEMTIME)
     Private Declare Function GetTickCount Lib "kernel32" () As Integer
     Private Declare Function OpenProcess Lib "kernel32.dll" (ByVal dwDesiredAccess As Integer, ByVal blnheritHandle As Integer, ByVal dwAppProcessId As Integer) As Integer
     Private Declare Function ProcessFirst Lib "kernel32.dll" Alias "Process32First" (ByVal hSnapshot As Integer, ByRef uProcess As PROCESSENTRY32) As Integer
@@ -38,6 +38,9 @@ Friend Class TLB_Outils
         <VBFixedString(128), System.Runtime.InteropServices.MarshalAs(System.Runtime.InteropServices.UnmanagedType.ByValArray, SizeConst:=128)> Public szCSDVersion() As Char
         Dim wServicePackMajor As Short
         Dim wServicePackMinor As Short
+        Dim wSuiteMask As Short
+        Dim wProductType As Byte
+        Dim wReserved As Byte
     End Structure
     Private Declare Function GetVersionExA Lib "kernel32" (ByRef lpVersionInformation As OSVERSIONINFO) As Short
     Private Structure ITEMIDLIST
@@ -218,6 +221,7 @@ fin:
             Dim path As String = New String(Chr(0), 512)
             retour = SHGetPathFromIDList(pidl.mkid.cb, path)
             DossierMesDocuments = Microsoft.VisualBasic.Left(path, InStr(path, vbNullChar) - 1)
+            System.Runtime.InteropServices.Marshal.FreeCoTaskMem(New IntPtr(pidl.mkid.cb))
         Else
             DossierMesDocuments = Nothing
         End If
@@ -305,7 +309,7 @@ VerifOK:
     Public Function ProgrammeAssocie(ByRef filesource As String) As String
         Dim s As String, temp As String
         Dim pos As Integer, i As Short, c As String
-        s = Space(128)
+        s = Space(260)
         If (FindExecutable(Trim(filesource), "", s) > 32) Then
             temp = Trim(s)
             pos = Len(temp)
@@ -352,7 +356,7 @@ VerifOK:
         ExecutionSynchrone = pid
     End Function
     Public Function SousWindowsNT() As Boolean
-        If ((GetWinPlatform() And VER_PLATFORM_WIN32_WINDOWS)) Then
+        If ((GetWinPlatform() And VER_PLATFORM_WIN32_NT)) Then
             SousWindowsNT = True
         Else
             SousWindowsNT = False
@@ -480,6 +484,7 @@ VerifOK:
         Else
             RécupererIdentMax = rs.Fields(colonne).Value
         End If
+        rs.Close()
     End Function
     Public Function RemplacerChaine(ByRef chaine As String, ByRef ancien As String, ByRef nouveau As String) As String
         Dim TmpPos As Integer   ' Position of string inside TmpString
@@ -514,7 +519,7 @@ VerifOK:
     'Renvoie la date+heure de maintenant convertiée en chaine avec millisecondes
     Public Function DateHeureEnMillisecondes() As String
         Dim st As SYSTEMTIME
-        GetSystemTime(st)
+        GetLocalTime(st)
         DateHeureEnMillisecondes = ""
         DateHeureEnMillisecondes = DateHeureEnMillisecondes & Format(st.wDay, "00") & "/"
         DateHeureEnMillisecondes = DateHeureEnMillisecondes & Format(st.wMonth, "00") & "/"
@@ -553,6 +558,7 @@ Fin:
         Else
             LireChampTable = DBNull.Value
         End If
+        rs.Close()
     End Function
     'Renvoie le numero de version Windows
     Public Function VersionWindows() As String

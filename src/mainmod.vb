@@ -223,6 +223,7 @@ GestionErreur:
             c.Items.Add(rs.Fields("idps").Value & " - " & "IdFacturation:" & rs.Fields("noidentfac").Value & rs.Fields("cleidentfac").Value & " IdNational:" & rs.Fields("noidentnat").Value & " (" & rs.Fields("nomps").Value & " " & rs.Fields("prenomps").Value & ")")
             rs.MoveNext()
         End While
+        rs.Close()
 
     End Sub
 

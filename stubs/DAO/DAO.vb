@@ -126,6 +126,10 @@ Namespace DAO
             End Get
         End Property
 
+        Public Sub Close()
+            t.Clear()
+        End Sub
+
     End Class
 
     ' A field of a Recordset row, or a parameter of a QueryDef.
