@@ -272,9 +272,9 @@ VerifOK:
         FormEstOuverte = gefunden
     End Function
     Public Sub FormAuPremierPlan(ByRef w As System.Windows.Forms.Form, ByRef ToujoursAuPremierPlan As Boolean)
-        Call SetWindowPos(w.Handle.ToInt32, conHwndTopmost, PixelsToTwipsX(w.Left) / TwipsPerPixelX(), PixelsToTwipsY(w.Top) / TwipsPerPixelY(), PixelsToTwipsX(w.Width) / TwipsPerPixelX(), PixelsToTwipsY(w.Height) / TwipsPerPixelY(), conSwpNoActivate Or conSwpShowWindow)
+        Call SetWindowPos(w.Handle.ToInt32, conHwndTopmost, w.Left, w.Top, w.Width, w.Height, conSwpNoActivate Or conSwpShowWindow)
         If Not ToujoursAuPremierPlan Then
-            Call SetWindowPos(w.Handle.ToInt32, conHwndNoTopmost, PixelsToTwipsX(w.Left) / TwipsPerPixelX(), PixelsToTwipsY(w.Top) / TwipsPerPixelY(), PixelsToTwipsX(w.Width) / TwipsPerPixelX(), PixelsToTwipsY(w.Height) / TwipsPerPixelY(), conSwpNoActivate Or conSwpShowWindow)
+            Call SetWindowPos(w.Handle.ToInt32, conHwndNoTopmost, w.Left, w.Top, w.Width, w.Height, conSwpNoActivate Or conSwpShowWindow)
         End If
     End Sub
     'Remplacer une chaine vide par null

@@ -15,13 +15,13 @@ Namespace Microsoft.VisualBasic.Compatibility.VB6
             Format = Strings.Format(Expression, Style)
         End Function
 
-        Public Function TwipsPerPixelX() As Single
+        Private Function TwipsPerPixelX() As Single
             Using g As Global.System.Drawing.Graphics = Global.System.Drawing.Graphics.FromHwnd(IntPtr.Zero)
                 TwipsPerPixelX = 1440 / g.DpiX
             End Using
         End Function
 
-        Public Function TwipsPerPixelY() As Single
+        Private Function TwipsPerPixelY() As Single
             Using g As Global.System.Drawing.Graphics = Global.System.Drawing.Graphics.FromHwnd(IntPtr.Zero)
                 TwipsPerPixelY = 1440 / g.DpiY
             End Using
