@@ -102,7 +102,7 @@ Friend Class TLB_Outils
     'Utiliser DoEventc pour ne pas geler l'application
     Public Sub Attendre(ByRef sec As Short)
         Dim ech As Date
-        ech = DateAdd(DateInterval.Second, CDbl(sec), Now)
+        ech = DateAdd(DateInterval.Second, sec, Now)
         Do
             System.Windows.Forms.Application.DoEvents()
         Loop While Now < ech
@@ -325,7 +325,6 @@ VerifOK:
         End If
     End Function
     Public Function RemplacerCRLFparBlanc(ByRef p As String) As String
-        Dim s As String
         Dim i As Short
         For i = 1 To Len(p)
             Select Case Asc(Microsoft.VisualBasic.Mid(p, i, 1))
@@ -348,7 +347,7 @@ VerifOK:
         pid = Shell(pathname, windowsstyle, False)
         Do
             System.Windows.Forms.Application.DoEvents()
-            hid = OpenProcess(&H400 Or 0, 1, pid)
+            hid = OpenProcess(&H400, 1, pid)
             If hid <> 0 Then
                 CloseHandle(hid)
             End If
@@ -563,10 +562,9 @@ Fin:
     'Renvoie le numero de version Windows
     Public Function VersionWindows() As String
         Dim info As OSVERSIONINFO
-        Dim platform As Short
         info.dwOSVersionInfoSize = 156
         info.szCSDVersion = Space(128)
-        platform = GetVersionExA(info)
+        GetVersionExA(info)
         Select Case info.dwPlatformId
             Case VER_PLATFORM_WIN32s : VersionWindows = "Windows 3.1"
             Case VER_PLATFORM_WIN32_WINDOWS

@@ -184,7 +184,6 @@ Module mainmod
     End Function
 
     Public Sub Log(ByRef msg As String)
-        Dim i As Short
         Dim fichier As String
 
         On Error GoTo GestionErreur
