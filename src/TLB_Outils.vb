@@ -99,7 +99,7 @@ Friend Class TLB_Outils
         End If
     End Function
     'Calculer la nouvelle date+heure de fin de calcul après avoir ajouté un délai d'attente
-    'Utiliser DoEventc pour ne pas geler l'application
+    'Utiliser DoEvents pour ne pas geler l'application
     Public Sub Attendre(ByRef sec As Short)
         Dim ech As Date
         ech = DateAdd(DateInterval.Second, sec, Now)
@@ -251,7 +251,7 @@ fin:
     'Renvoie True si le fichier est ouvert par quelqu'un et utilisé, False sinon
     'Attention : modification du timestamp (recopier ensuite la date originelle)
     Public Function EnCoursUtilisation(ByRef fichier As Object, ByRef FileNoToUse As Integer) As Boolean
-        'Si accès au fichier impossible, alors il est verrouillé par une autre in-stance
+        'Si accès au fichier impossible, alors il est verrouillé par une autre instance
         On Error GoTo VerifOK
         FileOpen(FileNoToUse, fichier, OpenMode.Append)
         FileClose(FileNoToUse)
@@ -286,7 +286,7 @@ VerifOK:
             NullSiVide = entree
         End If
     End Function
-    'Retourne le conent de la chaine soumis au controle SQL
+    'Retourne le contenu de la chaine soumis au controle SQL
     Public Function PreparerPourSQL(ByRef chaine As String) As String
         Dim result As String
         Dim i As Short
@@ -383,7 +383,7 @@ VerifOK:
         Kill(Dossier + "*.*")
         RmDir(Dossier)
     End Sub
-    'entree = campo TextBox bound à un champ d'une source de données
+    'entree = zone TextBox liée à un champ d'une source de données
     'champ null : retourne ""
     Public Function VideSiNull(ByRef entree As Object) As String
         If IsDBNull(entree) Then
@@ -515,7 +515,7 @@ VerifOK:
         LireFichierBinaire = InputString(FileHandle, fsize)
         FileClose(FileHandle)
     End Function
-    'Renvoie la date+heure de maintenant convertiée en chaine avec millisecondes
+    'Renvoie la date+heure de maintenant convertie en chaine avec millisecondes
     Public Function DateHeureEnMillisecondes() As String
         Dim st As SYSTEMTIME
         GetLocalTime(st)

@@ -43,7 +43,7 @@ Module mainmod
     Public Declare Function GetTempPath Lib "kernel32" Alias "GetTempPathA" (ByVal nBufferLength As Integer, ByVal lpBuffer As String) As Integer
     ' Paramètres :
     '   Pointeur sur une chaîne de caractères représentant une unité de disque ou un répertoire.
-    '   Pointeur sur le nombre de secteurs par cluster (l'unité allocatinon).
+    '   Pointeur sur le nombre de secteurs par cluster (l'unité d'allocation).
     '   Pointeur sur le nombre d'octets par secteur.
     '   Pointeur sur le nombre de clusters libres.
     '   Pointeur sur le nombre total de clusters de l'unité de disque ou du répertoire.
