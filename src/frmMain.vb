@@ -76,7 +76,7 @@ Friend Class frmMain
         Dim outils As New TLB_Outils
         Dim lots() As String, chaine As String
         Dim fichiers() As String, nbf As Short
-        Dim BAL As String, BALIn As String
+        Dim BAL As String, BALIn As String, temp As String
         Dim i As Integer, n As Integer
         Dim qd As DAO.QueryDef
 
@@ -134,10 +134,10 @@ Friend Class frmMain
                     Ecrire(n & " message(s) " & cboCD.Text & " supprimé(s)")
                 End If
             Case 6
-                BAL = outils.DossierWindowsTemp()
-                If Len(BAL) > 0 Then
-                    SuppressionDossier(BAL, False)
-                    Ecrire("Dossier temporaire vidé : " & BAL)
+                temp = outils.DossierWindowsTemp()
+                If Len(temp) > 0 Then
+                    SuppressionDossier(temp, False)
+                    Ecrire("Dossier temporaire vidé : " & temp)
                 Else
                     Ecrire("Dossier temporaire inconnu")
                 End If
